@@ -2,25 +2,6 @@ Option Explicit On
 
 Module Module1
     ''' <summary>
-    ''' The ANSI alias marshals the string arguments in the system code page.
-    ''' </summary>
-    Public Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" _
-    (ByVal hwnd As Integer, _
-    ByVal lpOperation As String, ByVal lpFile As String, _
-    ByVal lpParameters As String, ByVal lpDirectory As String, _
-    ByVal nShowCmd As Integer) As Integer
-
-    Public Declare Function GetWindowPlacement Lib "user32" ( _
-    ByVal hwnd As Integer, _
-    ByRef lpwndpl As WINDOWPLACEMENT) As Integer
-
-    ''' <summary>
-    ''' This blocks the calling thread, so the form freezes when it is called from the UI thread.
-    ''' </summary>
-    Public Declare Sub Sleep Lib "kernel32" Alias "Sleep" _
-    (ByVal dwMilliseconds As Integer)
-
-    ''' <summary>
     ''' Upper bound 1 means two draft slots, indexes 0 and 1.
     ''' </summary>
     Public g_typDraftArray(1) As DRAFT

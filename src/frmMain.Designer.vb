@@ -26,7 +26,7 @@
 	Public WithEvents _cmdPoListRef_0 As System.Windows.Forms.Button
 	Public WithEvents _cmdPoListExe_0 As System.Windows.Forms.Button
 	Public dlgPoListOpen As System.Windows.Forms.OpenFileDialog
-	Public WithEvents WebBrowser1 As System.Windows.Forms.WebBrowser
+	Public WithEvents WebBrowser1 As MSHTML.WebBrowser
     Public WithEvents lblResult As System.Windows.Forms.Label
     Public WithEvents _lblPoList_1 As System.Windows.Forms.Label
 	Public WithEvents _lblPoList_0 As System.Windows.Forms.Label
@@ -56,7 +56,7 @@
         Me._cmdPoListRef_0 = New System.Windows.Forms.Button
         Me._cmdPoListExe_0 = New System.Windows.Forms.Button
         Me.dlgPoListOpen = New System.Windows.Forms.OpenFileDialog
-        Me.WebBrowser1 = New System.Windows.Forms.WebBrowser
+        Me.WebBrowser1 = New MSHTML.WebBrowser
         Me.lblResult = New System.Windows.Forms.Label
         Me._lblPoList_1 = New System.Windows.Forms.Label
         Me._lblPoList_0 = New System.Windows.Forms.Label
