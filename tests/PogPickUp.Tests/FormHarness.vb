@@ -1,0 +1,84 @@
+' Runs each test's body on one UI thread, where the form lives, and closes the modal boxes the
+' form opens, noting their text.
+Friend Module FormHarness
+
+    Private ReadOnly s_queue As New Concurrent.BlockingCollection(Of Action)
+    Private s_thread As Threading.Thread
+
+    Public Sub OnUiThread(ByVal body As Action)
+        If s_thread Is Nothing Then
+            s_thread = New Threading.Thread(Sub()
+                                                For Each work As Action In s_queue.GetConsumingEnumerable()
+                                                    work()
+                                                Next
+                                            End Sub) With {.IsBackground = True}
+            s_thread.SetApartmentState(Threading.ApartmentState.STA)
+            s_thread.Start()
+        End If
+        Dim failure As Exception = Nothing
+        Dim done As New Threading.ManualResetEventSlim()
+        s_queue.Add(Sub()
+                        Try
+                            body()
+                        Catch ex As Exception
+                            failure = ex
+                        Finally
+                            done.Set()
+                        End Try
+                    End Sub)
+        done.Wait()
+        If failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw()
+    End Sub
+
+    ' ppu.ini and the log sit where the program puts them, beside the program.
+    Public ReadOnly Property IniPath As String
+        Get
+            Return IO.Path.Combine(PogPickUp.My.MyProject.Application.Info.DirectoryPath, "ppu.ini")
+        End Get
+    End Property
+
+    ' Starts the form with a ppu.ini of these lines, or with none.
+    Public Function OpenForm(ByVal ParamArray iniLines() As String) As PogPickUp.frmMain
+        IO.File.Delete(IniPath)
+        If iniLines.Length > 0 Then IO.File.WriteAllLines(IniPath, iniLines)
+        Dim form As New PogPickUp.frmMain()
+        form.Show()
+        Application.DoEvents()
+        Return form
+    End Function
+
+    ' Pumps messages until the condition holds or the time is up.
+    Public Sub WaitFor(ByVal condition As Func(Of Boolean), ByVal seconds As Integer)
+        Dim limit As Date = Now.AddSeconds(seconds)
+        Do Until condition() OrElse Now > limit
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+
+    ' While it lives, every other form that opens (message box, file dialog) is noted and closed.
+    Public Class BoxCloser
+        Implements IDisposable
+
+        Public ReadOnly Texts As New List(Of String)
+        Private WithEvents m_timer As New Timer With {.Interval = 50}
+
+        Public Sub New()
+            m_timer.Start()
+        End Sub
+
+        Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_timer.Tick
+            For Each box As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                If TypeOf box Is PogPickUp.frmMain OrElse Not box.Visible Then Continue For
+                Dim field As Reflection.FieldInfo = box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Texts.Add(If(field Is Nothing, box.Text, CStr(field.GetValue(box))))
+                box.Close()
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            m_timer.Dispose()
+        End Sub
+    End Class
+
+End Module
