@@ -81,10 +81,11 @@ Module Win32
         Threading.Thread.Sleep(dwMilliseconds)
     End Sub
 
-    ' Opens the file with the program associated with its type. Like Windows, it returns a value
-    ' above 32 on success and an error code (31, no association) when nothing opens it.
+    ' Opens the file with the program associated with its type, through the desktop's opener
+    ' xdg-open (Mono's UseShellExecute starts only programs). Like Windows, it returns a value above
+    ' 32 on success and an error code (31, no association) when nothing opens it.
     Public Function ShellExecute(ByVal hwnd As Integer, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Integer) As Integer
-        Dim info As New ProcessStartInfo(lpFile, lpParameters) With {.UseShellExecute = True, .Verb = lpOperation, .WorkingDirectory = lpDirectory}
+        Dim info As New ProcessStartInfo("xdg-open", """" & lpFile & """") With {.UseShellExecute = False, .WorkingDirectory = lpDirectory}
         Try
             Process.Start(info)
             Return 33
