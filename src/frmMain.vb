@@ -515,9 +515,10 @@ L0:
 		End Try
 		
 L0: 
-		' Releases the COM references still held when the function exits, on every path.
-		If varPiece Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varPiece)
-		If varA Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varA)
+		' Releases the COM references still held when the function exits, on every path. Elements
+		' that are not COM objects (the browser stand-in's) hold none.
+		If varPiece Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varPiece) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varPiece)
+		If varA Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varA) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varA)
 	End Function
 	
 	''' <summary>
@@ -733,12 +734,12 @@ L0:
 		End Try
 		
 L0: 
-		If varData Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varData)
-		If varTD Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTD)
-		If varHeader Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varHeader)
-		If varTH Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTH)
-		If varTable Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTable)
-		If varTableList Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTableList)
+		If varData Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varData) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varData)
+		If varTD Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varTD) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTD)
+		If varHeader Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varHeader) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varHeader)
+		If varTH Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varTH) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTH)
+		If varTable Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varTable) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTable)
+		If varTableList Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varTableList) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTableList)
 	End Function
 	
 	Private Function Date_Get(ByRef strSource As String, ByRef datDate As Date) As Boolean
@@ -1177,16 +1178,16 @@ L0:
 		End Try
 		
 L0: 
-		If varImage Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varImage)
-		If varAnchor Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varAnchor)
-		If varAnchorList Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varAnchorList)
-        If varPhrase Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varPhrase)
-		If varCell Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varCell)
-		If varData Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varData)
-		If varBody Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varBody)
-		If varRow Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varRow)
-		If varTable Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTable)
-		If varTable2 Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTable2)
+		If varImage Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varImage) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varImage)
+		If varAnchor Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varAnchor) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varAnchor)
+		If varAnchorList Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varAnchorList) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varAnchorList)
+        If varPhrase Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varPhrase) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varPhrase)
+		If varCell Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varCell) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varCell)
+		If varData Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varData) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varData)
+		If varBody Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varBody) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varBody)
+		If varRow Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varRow) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varRow)
+		If varTable Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varTable) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTable)
+		If varTable2 Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varTable2) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTable2)
 	End Function
 	
 	Private Function GradeRaceKind_Get(ByRef strSource As String) As String
@@ -1467,11 +1468,11 @@ L0:
 		End Try
 		
 L0: 
-		If varCell Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varCell)
-		If varRow Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varRow)
-		If varTable2 Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTable2)
-		If varTable Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTable)
-		If varBody Is Nothing = False Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varBody)
+		If varCell Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varCell) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varCell)
+		If varRow Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varRow) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varRow)
+		If varTable2 Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varTable2) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTable2)
+		If varTable Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varTable) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTable)
+		If varBody Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varBody) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varBody)
 	End Function
 	
 	Private Function JockeyName_Get(ByRef strSource As String) As String
@@ -1689,7 +1690,7 @@ L0:
 	''' </summary>
 	Private Function Entry_Check() As Boolean
 		Dim lngIndexF, lngIndexK, lngIndexR, lngIndexH, lngIndexO, lngCounter As Integer
-		Dim bolCheck As Boolean
+		Dim bolCheck(UBound(g_typDraftArray)) As Boolean
 		Dim strHorseName, strJockeyName, strOwnerName, strWork, strRace As String
 		Dim sbWork As New System.Text.StringBuilder
 		
@@ -1708,7 +1709,7 @@ L0:
 		
 		For lngIndexK = 0 To UBound(g_typKaisaiArray)
 			For lngIndexR = 0 To UBound(g_typKaisaiArray(lngIndexK).typRaceArray)
-				bolCheck = False
+				ReDim bolCheck(UBound(g_typDraftArray))
 				For lngIndexH = 0 To UBound(g_typKaisaiArray(lngIndexK).typRaceArray(lngIndexR).typHorseArray)
 					For lngIndexF = 0 To UBound(g_typDraftArray)
 						If g_typDraftArray(lngIndexF).bolChecked Then
@@ -1716,7 +1717,7 @@ L0:
 							
 							For lngIndexO = 0 To UBound(g_typDraftArray(lngIndexF).typOwnerArray)
 								If g_typKaisaiArray(lngIndexK).typRaceArray(lngIndexR).typHorseArray(lngIndexH).strHorseName = g_typDraftArray(lngIndexF).typOwnerArray(lngIndexO).strHorseName Then
-									If bolCheck = False Then
+									If bolCheck(lngIndexF) = False Then
 										' A blank line separates races. There is none before the
 										' first race in a list.
 										If g_typDraftArray(lngIndexF).strEntryText = "" = False Then
@@ -1749,7 +1750,7 @@ L0:
 										sbWork.Append(strWork)
 										sbWork.Append(g_typKaisaiArray(lngIndexK).typRaceArray(lngIndexR).strRaceName)
 										sbWork.Append(vbNewLine)
-										bolCheck = True
+										bolCheck(lngIndexF) = True
 									End If
 									strHorseName = g_typDraftArray(lngIndexF).typOwnerArray(lngIndexO).strHorseName
 									strJockeyName = g_typKaisaiArray(lngIndexK).typRaceArray(lngIndexR).typHorseArray(lngIndexH).strJockeyName
@@ -1964,7 +1965,6 @@ L0:
 							strErr = varCell.innerText
 							Call Error_Output(strErr & "です。最初からやり直してください。", strErrFunc, strErrFuncEng)
 							
-							ErrorPage_Check = True
 							GoTo L0
 						End If
 					End If
