@@ -73,11 +73,42 @@ Friend Module FormHarness
                 Dim field As Reflection.FieldInfo = box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                 Texts.Add(If(field Is Nothing, box.Text, CStr(field.GetValue(box))))
                 box.Close()
+                ' A box that keeps coming back is stopped the way a user would, with 中止.
+                If Texts.Count = 5 Then PogPickUp.g_bolStop = True
             Next
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
             m_timer.Dispose()
+        End Sub
+    End Class
+
+    ' The site stand-in, started on a free port with this card; the program reaches it as its proxy.
+    Public Class Site
+        Implements IDisposable
+
+        Public ReadOnly CardPath As String = IO.Path.GetTempFileName()
+        Private ReadOnly m_process As Process
+
+        Public Sub New(ByVal ParamArray card() As String)
+            IO.File.WriteAllLines(CardPath, card)
+            Dim port As Integer = FreePort()
+            m_process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" {2}", IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Site).Assembly.Location), "jra.exe"), CardPath, port)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            m_process.StandardOutput.ReadLine()
+            Net.WebRequest.DefaultWebProxy = New Net.WebProxy("127.0.0.1", port)
+        End Sub
+
+        Public Shared Function FreePort() As Integer
+            Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            listener.Start()
+            FreePort = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+            listener.Stop()
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            m_process.Kill()
+            m_process.WaitForExit()
+            IO.File.Delete(CardPath)
         End Sub
     End Class
 
