@@ -73,7 +73,7 @@ Module Win32
             Loop
             lines.Insert(lngAt, lpKeyName & "=" & lpString)
         End If
-        IO.File.WriteAllLines(lpFileName, lines, Text.Encoding.Default)
+        IO.File.WriteAllBytes(lpFileName, Text.Encoding.Default.GetBytes(String.Join(vbCrLf, lines) & vbCrLf))
         Return 1
     End Function
 
