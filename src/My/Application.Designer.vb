@@ -1,10 +1,5 @@
-Option Strict On
-Option Explicit On
-
-
 Namespace My
 
-    'メモ: このファイルは自動生成されました。直接変更しないでください。
     Partial Friend Class MyApplication
 
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
