@@ -91,7 +91,7 @@ Namespace MSHTML
         End Property
 
         Public Function getElementsByTagName(ByVal v As String) As IHTMLElementCollection
-            Return New ElementCollection(m_page.DocumentNode.Descendants(v.ToLowerInvariant()))
+            Return New HTMLElement(m_page.DocumentNode).getElementsByTagName(v)
         End Function
     End Class
 
