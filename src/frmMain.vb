@@ -192,6 +192,7 @@ L0:
 		
 		strCurrent = txtPoList(Index).Text
         ' A cancelled dialog leaves an empty name, and the previous path is then restored.
+        dlgPoListOpen.FileName = ""
         dlgPoListOpen.ShowDialog()
         txtPoList(Index).Text = dlgPoListOpen.FileName
         If txtPoList(Index).Text = "" Then

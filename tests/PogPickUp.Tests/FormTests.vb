@@ -67,6 +67,8 @@ Public Class FormTests
         OnUiThread(Sub()
                        Dim form As PogPickUp.frmMain = OpenForm()
                        form.txtPoList(1).Text = "/tmp/kept.txt"
+                       ' An earlier pick on the other list leaves its name in the dialog.
+                       form.dlgPoListOpen.FileName = "/tmp/picked-for-a.txt"
                        Using boxes As New BoxCloser()
                            form.cmdPoListRef(1).PerformClick()
                            Assert.Single(boxes.Texts)
