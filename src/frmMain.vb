@@ -2008,7 +2008,8 @@ L0:
         My.Computer.Clipboard.Clear()
         ' The Ctrl+A handler is reused to select all text before the selection is copied.
         txtPickList_KeyDown(txtPickList, New System.Windows.Forms.KeyEventArgs(Keys.A Or Keys.Control))
-        My.Computer.Clipboard.SetText(Me.txtPickList.SelectedText)
+        ' An empty result has nothing to copy, and the clipboard stays cleared.
+        If Me.txtPickList.SelectedText = "" = False Then My.Computer.Clipboard.SetText(Me.txtPickList.SelectedText)
         txtPickList.Focus()
     End Sub
 	

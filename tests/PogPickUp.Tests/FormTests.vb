@@ -98,6 +98,11 @@ Public Class FormTests
     Public Sub CopyAndCtrlASelectTheWholeResult()
         OnUiThread(Sub()
                        Dim form As PogPickUp.frmMain = OpenForm()
+                       ' Before a search the result is empty, and so is what Copy leaves.
+                       Clipboard.SetText("old")
+                       form.cmdCopy.PerformClick()
+                       Assert.Equal("", Clipboard.GetText())
+
                        form.txtPickList.Text = "1/5 中山 １Ｒ" & vbCrLf & "馬主 ホース 騎手" & vbCrLf
                        Dim keyDown = Sub(keys As Keys) GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form.txtPickList, {New KeyEventArgs(keys)})
                        form.txtPickList.Select(0, 0)
