@@ -297,16 +297,16 @@ L0:
 	''' change nothing.
 	''' </summary>
 	Private Sub Button_Set(ByVal lngNum As Integer)
-		Dim Dummy As Integer
+		Dim lngIndex As Integer
 		
-		For Dummy = 0 To 1
+		For lngIndex = 0 To 1
 			If lngNum = 0 Then
 				Me.cmdPickUp.Enabled = False
 				Me.cmdCopy.Enabled = False
-                Me.cbxPoList(Dummy).Enabled = False
-				Me.txtPoList(Dummy).Enabled = False
-				Me.cmdPoListRef(Dummy).Enabled = False
-				Me.cmdPoListExe(Dummy).Enabled = False
+                Me.cbxPoList(lngIndex).Enabled = False
+				Me.txtPoList(lngIndex).Enabled = False
+				Me.cmdPoListRef(lngIndex).Enabled = False
+				Me.cmdPoListExe(lngIndex).Enabled = False
 				Me.cmdQuit.Text = "中止"
 				g_bolPick = True
 				' The stop flag is cleared only when a search starts. A stale Stop click cannot
@@ -315,14 +315,14 @@ L0:
 			ElseIf lngNum = 1 Then 
 				Me.cmdPickUp.Enabled = True
 				Me.cmdCopy.Enabled = True
-                Me.cbxPoList(Dummy).Enabled = True
-				Me.txtPoList(Dummy).Enabled = True
-				Me.cmdPoListRef(Dummy).Enabled = True
-				Me.cmdPoListExe(Dummy).Enabled = True
+                Me.cbxPoList(lngIndex).Enabled = True
+				Me.txtPoList(lngIndex).Enabled = True
+				Me.cmdPoListRef(lngIndex).Enabled = True
+				Me.cmdPoListExe(lngIndex).Enabled = True
 				Me.cmdQuit.Text = "終了"
 				g_bolPick = False
 			End If
-		Next Dummy
+		Next lngIndex
 	End Sub
 	
 	Private Function HorseList_Get() As Boolean
@@ -464,7 +464,7 @@ L0:
 	Private Function SiteMap_Parse() As Boolean
 		Dim lngIndex As Integer
 		Dim varA As IHTMLElementCollection = Nothing
-		Dim varPiece As HTMLAnchorElement = Nothing
+		Dim varAnchor As HTMLAnchorElement = Nothing
 		
 		SiteMap_Parse = False
 		g_strShutsubaAction = ""
@@ -477,16 +477,16 @@ L0:
 			End If
 			
 			For lngIndex = 0 To varA.length - 1
-                varPiece = CType(varA.item(lngIndex, System.Reflection.Missing.Value), HTMLAnchorElement)
-                If varPiece Is Nothing Then
+                varAnchor = CType(varA.item(lngIndex, System.Reflection.Missing.Value), HTMLAnchorElement)
+                If varAnchor Is Nothing Then
                     Call Error_Output("Aタグ取得エラーです。", "サイトマップ解析処理", "SiteMap_Parse")
                     GoTo L0
                 End If
 				
 				' The first anchor whose text is exactly "出馬表" supplies the action for the meeting
 				' selection page.
-				If varPiece.innerText = "出馬表" Then
-					g_strShutsubaAction = DoAction_Get(varPiece.outerHTML)
+				If varAnchor.innerText = "出馬表" Then
+					g_strShutsubaAction = DoAction_Get(varAnchor.outerHTML)
 					Exit For
 				End If
                 
@@ -518,7 +518,7 @@ L0:
 L0: 
 		' Releases the COM references still held when the function exits, on every path. Elements
 		' that are not COM objects (the browser stand-in's) hold none.
-		If varPiece Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varPiece) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varPiece)
+		If varAnchor Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varAnchor) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varAnchor)
 		If varA Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varA) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varA)
 	End Function
 	
@@ -843,9 +843,9 @@ L0:
 		Dim lngRaceIndex As Integer
 		Dim varTable As HTMLTable
 		Dim strInnerText As String
-		Dim varData As IHTMLElementCollection = Nothing
-		Dim varTable2 As IHTMLElementCollection = Nothing
-		Dim varBody As IHTMLElementCollection = Nothing
+		Dim varTD As IHTMLElementCollection = Nothing
+		Dim varTableList As IHTMLElementCollection = Nothing
+		Dim varTR As IHTMLElementCollection = Nothing
 		Dim varAnchorList As IHTMLElementCollection = Nothing
 		Dim varCell As HTMLTableCell
 		Dim varRow As HTMLTableRow = Nothing
@@ -856,19 +856,19 @@ L0:
 		Kaisai_Parse = False
 		varTable = Nothing
 		varCell = Nothing
-		varData = Nothing
+		varTD = Nothing
 		lngRaceIndex = 0
 		
 		Try
 			'全てのレースを表示対応版
-			varData = CType(WebBrowser1.Document.DomDocument.getElementsByTagName("td"), IHTMLElementCollection)
-			If varData.length = 0 Then
+			varTD = CType(WebBrowser1.Document.DomDocument.getElementsByTagName("td"), IHTMLElementCollection)
+			If varTD.length = 0 Then
 				Call Error_Output("TDタグ一括取得エラーです。", "出馬表（" & g_typKaisaiArray(lngIndex).strKaisaiName & "）解析処理", "Kaisai_Parse")
 				GoTo L0
 			End If
 			g_typKaisaiArray(lngIndex).strAction2 = ""
-			For lngIndexT = 0 To varData.length - 1
-				varCell = CType(varData.item(lngIndexT, System.Reflection.Missing.Value), HTMLTableCell)
+			For lngIndexT = 0 To varTD.length - 1
+				varCell = CType(varTD.item(lngIndexT, System.Reflection.Missing.Value), HTMLTableCell)
 				If varCell Is Nothing Then
 					Call Error_Output("TDタグ取得エラーです。", "出馬表（" & g_typKaisaiArray(lngIndex).strKaisaiName & "）解析処理", "Kaisai_Parse")
 					GoTo L0
@@ -904,23 +904,23 @@ L0:
 				GoTo L0
 			End If
 			
-			varTable2 = CType(WebBrowser1.Document.DomDocument.getElementsByTagName("table"), IHTMLElementCollection)
-			If varTable2.length = 0 Then
+			varTableList = CType(WebBrowser1.Document.DomDocument.getElementsByTagName("table"), IHTMLElementCollection)
+			If varTableList.length = 0 Then
 				Call Error_Output("TABLEタグ一括取得エラーです。", "出馬表（" & g_typKaisaiArray(lngIndex).strKaisaiName & "）解析処理", "Kaisai_Parse")
 				GoTo L0
 			End If
-			For lngIndexT = 0 To varTable2.length - 1
-				varTable = CType(varTable2.item(lngIndexT, System.Reflection.Missing.Value), HTMLTable)
+			For lngIndexT = 0 To varTableList.length - 1
+				varTable = CType(varTableList.item(lngIndexT, System.Reflection.Missing.Value), HTMLTable)
 				If varTable Is Nothing Then
 					Call Error_Output("TABLEタグ取得エラーです。", "出馬表（" & g_typKaisaiArray(lngIndex).strKaisaiName & "）解析処理", "Kaisai_Parse")
 					GoTo L0
 				End If
 				
 				If varTable.className = "raceList" Then
-					varBody = varTable.getElementsByTagName("TR")
+					varTR = varTable.getElementsByTagName("TR")
 					' At least the two header rows plus one race pair are needed, hence fewer than
 					' 4 rows is an error.
-					If varBody Is Nothing = True Or varBody.length < 4 Then
+					If varTR Is Nothing = True Or varTR.length < 4 Then
 						Call Error_Output("TRタグ一括取得エラーです。", "出馬表（" & g_typKaisaiArray(lngIndex).strKaisaiName & "）解析処理", "Kaisai_Parse")
 						GoTo L0
 					End If
@@ -928,21 +928,21 @@ L0:
 					' Each race takes a pair of rows after two header rows, so only even rows from
 					' 2 are read. The odd row after each one holds the special conditions, read
 					' below when bolNew is set. With 4 rows, only row 2 is read.
-					For lngIndexD = 2 To varBody.length - 2 Step 2
+					For lngIndexD = 2 To varTR.length - 2 Step 2
 						bolNew = False
-						varRow = CType(varBody.item(lngIndexD, System.Reflection.Missing.Value), HTMLTableRow)
+						varRow = CType(varTR.item(lngIndexD, System.Reflection.Missing.Value), HTMLTableRow)
 						If varRow Is Nothing Then
 							Call Error_Output("TRタグ取得エラーです。", "出馬表（" & g_typKaisaiArray(lngIndex).strKaisaiName & "）解析処理", "Kaisai_Parse")
 							GoTo L0
 						End If
-						varData = varRow.getElementsByTagName("TD")
-						If varData Is Nothing = True Or varData.length < 7 Then
+						varTD = varRow.getElementsByTagName("TD")
+						If varTD Is Nothing = True Or varTD.length < 7 Then
 							Call Error_Output("TDタグ一括取得エラーです。", "出馬表（" & g_typKaisaiArray(lngIndex).strKaisaiName & "）解析処理", "Kaisai_Parse")
 							GoTo L0
 						End If
 						
 						'レース番号
-						varCell = CType(varData.item(0, System.Reflection.Missing.Value), HTMLTableCell)
+						varCell = CType(varTD.item(0, System.Reflection.Missing.Value), HTMLTableCell)
                         If varCell Is Nothing Or varCell.children.Length = 0 Then
                             Call Error_Output("TDタグ（レース番号）取得エラーです。", "出馬表（" & g_typKaisaiArray(lngIndex).strKaisaiName & "）解析処理", "Kaisai_Parse")
                             GoTo L0
@@ -1014,7 +1014,7 @@ L0:
 						End If
 						
 						'発走時刻
-						varCell = CType(varData.item(1, System.Reflection.Missing.Value), HTMLTableCell)
+						varCell = CType(varTD.item(1, System.Reflection.Missing.Value), HTMLTableCell)
 						If varCell Is Nothing Then
 							Call Error_Output("TDタグ（発走時刻）取得エラーです。", "出馬表（" & g_typKaisaiArray(lngIndex).strKaisaiName & "）解析処理", "Kaisai_Parse")
 							GoTo L0
@@ -1027,7 +1027,7 @@ L0:
 						g_typKaisaiArray(lngIndex).typRaceArray(lngRaceIndex).strStartTime = strInnerText
 						
 						'レース名
-						varCell = CType(varData.item(2, System.Reflection.Missing.Value), HTMLTableCell)
+						varCell = CType(varTD.item(2, System.Reflection.Missing.Value), HTMLTableCell)
 						If varCell Is Nothing Then
 							Call Error_Output("TDタグ（レース名）取得エラーです。", "出馬表（" & g_typKaisaiArray(lngIndex).strKaisaiName & "）解析処理", "Kaisai_Parse")
 							GoTo L0
@@ -1068,7 +1068,7 @@ L0:
 						End If
 						
 						'距離
-						varCell = CType(varData.item(4, System.Reflection.Missing.Value), HTMLTableCell)
+						varCell = CType(varTD.item(4, System.Reflection.Missing.Value), HTMLTableCell)
 						If varCell Is Nothing Then
 							Call Error_Output("TDタグ（距離）取得エラーです。", "出馬表（" & g_typKaisaiArray(lngIndex).strKaisaiName & "）解析処理", "Kaisai_Parse")
 							GoTo L0
@@ -1083,7 +1083,7 @@ L0:
 						g_typKaisaiArray(lngIndex).typRaceArray(lngRaceIndex).strDistance = Strings.Left(strInnerText, Len(strInnerText) - 1)
 						
 						'芝／ダ
-						varCell = CType(varData.item(5, System.Reflection.Missing.Value), HTMLTableCell)
+						varCell = CType(varTD.item(5, System.Reflection.Missing.Value), HTMLTableCell)
 						If varCell Is Nothing Then
 							Call Error_Output("TDタグ（芝／ダ）取得エラーです。", "出馬表（" & g_typKaisaiArray(lngIndex).strKaisaiName & "）解析処理", "Kaisai_Parse")
 							GoTo L0
@@ -1102,7 +1102,7 @@ L0:
                         End If
 
                         '出走頭数
-						varCell = CType(varData.item(6, System.Reflection.Missing.Value), HTMLTableCell)
+						varCell = CType(varTD.item(6, System.Reflection.Missing.Value), HTMLTableCell)
 						If varCell Is Nothing Then
 							Call Error_Output("TDタグ（出走頭数）取得エラーです。", "出馬表（" & g_typKaisaiArray(lngIndex).strKaisaiName & "）解析処理", "Kaisai_Parse")
 							GoTo L0
@@ -1119,7 +1119,7 @@ L0:
                         If bolNew Then
                             ' The row after the race row holds the conditions used for the class
                             ' suffix.
-                            varRow = CType(varBody.item(lngIndexD + 1, System.Reflection.Missing.Value), HTMLTableRow)
+                            varRow = CType(varTR.item(lngIndexD + 1, System.Reflection.Missing.Value), HTMLTableRow)
                             If varRow Is Nothing Or varRow.hasChildNodes = False Or varRow.children.Length = 0 Then
                                 Call Error_Output("TRタグ（特別条件）取得エラーです。", "出馬表（" & g_typKaisaiArray(lngIndex).strKaisaiName & "）解析処理", "Kaisai_Parse")
                                 GoTo L0
@@ -1184,11 +1184,11 @@ L0:
 		If varAnchorList Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varAnchorList) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varAnchorList)
         If varPhrase Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varPhrase) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varPhrase)
 		If varCell Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varCell) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varCell)
-		If varData Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varData) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varData)
-		If varBody Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varBody) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varBody)
+		If varTD Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varTD) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTD)
+		If varTR Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varTR) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTR)
 		If varRow Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varRow) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varRow)
 		If varTable Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varTable) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTable)
-		If varTable2 Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varTable2) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTable2)
+		If varTableList Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varTableList) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTableList)
 	End Function
 	
 	Private Function GradeRaceKind_Get(ByRef strSource As String) As String
@@ -1337,8 +1337,8 @@ L0:
 		Dim lngCounter As Integer
 		Dim lngRaceIndex As Integer
 		Dim varTable As HTMLTable
-		Dim varBody As IHTMLElementCollection = Nothing
-		Dim varTable2 As HTMLTableSection = Nothing
+		Dim varTableList As IHTMLElementCollection = Nothing
+		Dim varBody As HTMLTableSection = Nothing
 		Dim varCell As HTMLTableCell
 		Dim varRow As HTMLTableRow = Nothing
 		Dim strInnerText As String
@@ -1346,18 +1346,18 @@ L0:
 		Race_Parse = False
 		varTable = Nothing
 		varCell = Nothing
-		varBody = Nothing
+		varTableList = Nothing
 		varRow = Nothing
 		lngRaceIndex = 0
 		
 		Try
-			varBody = CType(WebBrowser1.Document.DomDocument.getElementsByTagName("table"), IHTMLElementCollection)
-			If varBody.length = 0 Then
+			varTableList = CType(WebBrowser1.Document.DomDocument.getElementsByTagName("table"), IHTMLElementCollection)
+			If varTableList.length = 0 Then
 				Call Error_Output("TABLEタグ一括取得エラーです。", "出馬表（" & g_typKaisaiArray(lngKaisaiIndex).strKaisaiName & "）（出走馬一覧）解析処理", "Race_Parse")
 				GoTo L0
 			Else
-				For lngIndexT = 0 To varBody.length - 1
-                    varTable = CType(varBody.item(lngIndexT, System.Reflection.Missing.Value), HTMLTable)
+				For lngIndexT = 0 To varTableList.length - 1
+                    varTable = CType(varTableList.item(lngIndexT, System.Reflection.Missing.Value), HTMLTable)
                     If varTable Is Nothing = True Or varTable.hasChildNodes = False Or varTable.children.Length = 0 Then
                         Call Error_Output("TABLEタグ取得エラーです。", "出馬表（" & g_typKaisaiArray(lngKaisaiIndex).strKaisaiName & "）（出走馬一覧）解析処理", "Race_Parse")
                         GoTo L0
@@ -1366,22 +1366,22 @@ L0:
 					' race in typRaceArray.
 					If varTable.className = "gray12" And varTable.bgColor = "#cccccc" Then
 						lngCounter = 0
-                        varTable2 = CType(varTable.children(0), HTMLTableSection)
-                        If varTable2 Is Nothing Then
+                        varBody = CType(varTable.children(0), HTMLTableSection)
+                        If varBody Is Nothing Then
                             Call Error_Output("TBODYタグ取得エラーです。", "出馬表（" & g_typKaisaiArray(lngKaisaiIndex).strKaisaiName & "）（出走馬一覧）解析処理", "Race_Parse")
                             GoTo L0
                         End If
 						' The body's child count minus the header row must equal the head count
 						' from the race list. Otherwise the tables do not line up with
 						' typRaceArray.
-						If g_typKaisaiArray(lngKaisaiIndex).typRaceArray(lngRaceIndex).lngHorseNumber <> varTable2.children.Length - 1 Then
+						If g_typKaisaiArray(lngKaisaiIndex).typRaceArray(lngRaceIndex).lngHorseNumber <> varBody.children.Length - 1 Then
 							Call Error_Output("TBODYタグ取得エラーです。", "出馬表（" & g_typKaisaiArray(lngKaisaiIndex).strKaisaiName & "）（出走馬一覧）解析処理", "Race_Parse")
 							GoTo L0
 						End If
 						' Starts at 1 to skip the header row. Column 2 is the horse name and
 						' column 6 is the jockey.
-						For lngIndexD = 1 To CInt(varTable2.children.Length - 1)
-							varRow = CType(varTable2.children(lngIndexD), HTMLTableRow)
+						For lngIndexD = 1 To CInt(varBody.children.Length - 1)
+							varRow = CType(varBody.children(lngIndexD), HTMLTableRow)
 							If varRow Is Nothing Then
 								Call Error_Output("TRタグ取得エラーです。", "出馬表（" & g_typKaisaiArray(lngKaisaiIndex).strKaisaiName & "）（出走馬一覧）解析処理", "Race_Parse")
 								GoTo L0
@@ -1471,9 +1471,9 @@ L0:
 L0: 
 		If varCell Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varCell) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varCell)
 		If varRow Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varRow) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varRow)
-		If varTable2 Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varTable2) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTable2)
-		If varTable Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varTable) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTable)
 		If varBody Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varBody) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varBody)
+		If varTable Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varTable) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTable)
+		If varTableList Is Nothing = False AndAlso System.Runtime.InteropServices.Marshal.IsComObject(varTableList) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(varTableList)
 	End Function
 	
 	Private Function JockeyName_Get(ByRef strSource As String) As String
@@ -1936,7 +1936,7 @@ L0:
 	Private Function ErrorPage_Check(ByRef strSource As String) As Boolean
 		Dim lngIndex As Integer
 		Dim strErr, strErrFunc, strErrFuncEng As String
-		Dim varTable As IHTMLElementCollection
+		Dim varTD As IHTMLElementCollection
 		Dim varCell As HTMLTableCell
 		
 		ErrorPage_Check = False
@@ -1950,14 +1950,14 @@ L0:
 			' This is the site's error page. Its message is in the first TD whose HTML contains a
 			' strong tag.
 			If InStr(strSource, "JRA内のリンクをクリックして") > 0 Then
-				varTable = CType(WebBrowser1.Document.DomDocument.getElementsByTagName("td"), IHTMLElementCollection)
-				If varTable Is Nothing = True Or varTable.length = 0 Then
+				varTD = CType(WebBrowser1.Document.DomDocument.getElementsByTagName("td"), IHTMLElementCollection)
+				If varTD Is Nothing = True Or varTD.length = 0 Then
 					Call Error_Output("TDタグ一括取得エラーです。", strErrFunc, strErrFuncEng)
 					GoTo L0
 				End If
 				
-				For lngIndex = 0 To varTable.length - 1
-					varCell = CType(varTable.item(lngIndex, System.Reflection.Missing.Value), HTMLTableCell)
+				For lngIndex = 0 To varTD.length - 1
+					varCell = CType(varTD.item(lngIndex, System.Reflection.Missing.Value), HTMLTableCell)
 					If varCell Is Nothing Then
 						Call Error_Output("TDタグ取得エラーです。", strErrFunc, strErrFuncEng)
 						GoTo L0
@@ -1977,7 +1977,7 @@ L0:
 			
 		End If
 L0: 
-		varTable = Nothing
+		varTD = Nothing
 		varCell = Nothing
 	End Function
 	
