@@ -42,9 +42,9 @@ Module Module1
         Public y As Integer
     End Structure
     Public Structure RECT
-        Public Left_Renamed As Integer
+        Public Left As Integer
         Public Top As Integer
-        Public Right_Renamed As Integer
+        Public Right As Integer
         Public Bottom As Integer
     End Structure
 

@@ -2065,8 +2065,8 @@ L0:
         ' Values are stored in twips to match what IniData_Get reads. At 15 twips per pixel, 727
         ' pixels are stored as 10905.
         lngTwipsX = CInt(VB6.TwipsPerPixelX())
-        Buff = WritePrivateProfileString("Form", "Left", CStr(lngTwipsX * wp.rcNormalPosition.Left_Renamed), m_strIniPath)
-        Buff = WritePrivateProfileString("Form", "Width", CStr(lngTwipsX * (wp.rcNormalPosition.Right_Renamed - wp.rcNormalPosition.Left_Renamed)), m_strIniPath)
+        Buff = WritePrivateProfileString("Form", "Left", CStr(lngTwipsX * wp.rcNormalPosition.Left), m_strIniPath)
+        Buff = WritePrivateProfileString("Form", "Width", CStr(lngTwipsX * (wp.rcNormalPosition.Right - wp.rcNormalPosition.Left)), m_strIniPath)
         lngTwipsY = CInt(VB6.TwipsPerPixelY())
         Buff = WritePrivateProfileString("Form", "Top", CStr(lngTwipsY * wp.rcNormalPosition.Top), m_strIniPath)
         Buff = WritePrivateProfileString("Form", "Height", CStr(lngTwipsY * (wp.rcNormalPosition.Bottom - wp.rcNormalPosition.Top)), m_strIniPath)

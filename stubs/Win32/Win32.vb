@@ -100,9 +100,9 @@ Module Win32
         If frm Is Nothing Then Return 0
         Dim rc As Drawing.Rectangle = If(frm.WindowState = FormWindowState.Normal, frm.Bounds, frm.RestoreBounds)
         lpwndpl.showCmd = If(frm.WindowState = FormWindowState.Maximized, 3, If(frm.WindowState = FormWindowState.Minimized, 2, 1))
-        lpwndpl.rcNormalPosition.Left_Renamed = rc.Left
+        lpwndpl.rcNormalPosition.Left = rc.Left
         lpwndpl.rcNormalPosition.Top = rc.Top
-        lpwndpl.rcNormalPosition.Right_Renamed = rc.Right
+        lpwndpl.rcNormalPosition.Right = rc.Right
         lpwndpl.rcNormalPosition.Bottom = rc.Bottom
         Return 1
     End Function
