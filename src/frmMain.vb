@@ -33,8 +33,7 @@ Friend Class frmMain
 			.CustomLocation = My.Application.Info.DirectoryPath	'パスはアプリケーションのディレクトリ
 			.Delimiter = ","								'CSV形式
 			.AutoFlush = True								'ファイルに直ちにライトバック
-            ' Code page 932 is Shift-JIS, so the Japanese messages in the log read correctly.
-            .Encoding = System.Text.Encoding.GetEncoding(932)	'エンコードを日本語に設定
+            .Encoding = g_SJIS	'エンコードを日本語に設定
         End With
 		
 		'INIファイルの場所を保存しておく
