@@ -1981,13 +1981,9 @@ L0:
 	End Function
 	
 	Private Sub WebBrowser1_ProgressChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.WebBrowserProgressChangedEventArgs) Handles WebBrowser1.ProgressChanged
-		Dim lngCurrent, lngMax As Integer
-		
-		lngCurrent = CInt(eventArgs.CurrentProgress)
-		lngMax = CInt(eventArgs.MaximumProgress)
 		' A CurrentProgress of -1 marks the navigation as finished. This is what the wait loops
 		' poll for.
-		If lngCurrent = -1 Then
+		If eventArgs.CurrentProgress = -1 Then
 			g_lngLoadCompleted = 1
 		End If
 	End Sub
