@@ -5,8 +5,6 @@ Friend Class frmMain
 	'INIファイルの場所
 	Private m_strIniPath As String
 	
-	'IniデータエントリーAPI
-	
 	<System.Diagnostics.DebuggerNonUserCode()> Public Sub New()
 		MyBase.New()
 		'この呼び出しは Windows フォーム デザイナで必要です。
