@@ -1377,7 +1377,7 @@ L0:
 						End If
 						' Starts at 1 to skip the header row. Column 2 is the horse name and
 						' column 6 is the jockey.
-						For lngIndexD = 1 To CInt(varBody.children.Length - 1)
+						For lngIndexD = 1 To varBody.children.Length - 1
 							varRow = CType(varBody.children(lngIndexD), HTMLTableRow)
 							If varRow Is Nothing Then
 								Call Error_Output("TRタグ取得エラーです。", "出馬表（" & g_typKaisaiArray(lngKaisaiIndex).strKaisaiName & "）（出走馬一覧）解析処理", "Race_Parse")
