@@ -1994,6 +1994,7 @@ L0:
 		If Shift = 2 And KeyCode = System.Windows.Forms.Keys.A Then
 			txtPickList.SelectionStart = 0
 			txtPickList.SelectionLength = Len(txtPickList.Text)
+			eventArgs.Handled = True
 		End If
 	End Sub
 	

@@ -47,6 +47,18 @@ Friend Module FormHarness
         Return form
     End Function
 
+    ' SendKeys sends to the window that holds X's input focus, and with no window manager under
+    ' Xvfb nothing gives it to the form.
+    Private Declare Function XOpenDisplay Lib "libX11.so.6" (ByVal name As IntPtr) As IntPtr
+    Private Declare Function XSetInputFocus Lib "libX11.so.6" (ByVal display As IntPtr, ByVal window As IntPtr, ByVal revertTo As Integer, ByVal time As IntPtr) As Integer
+    Private Declare Function XCloseDisplay Lib "libX11.so.6" (ByVal display As IntPtr) As Integer
+
+    Public Sub GiveInputFocus(ByVal form As Form)
+        Dim display As IntPtr = XOpenDisplay(IntPtr.Zero)
+        XSetInputFocus(display, form.Handle, 2, IntPtr.Zero)
+        XCloseDisplay(display)
+    End Sub
+
     ' Pumps messages until the condition holds or the time is up.
     Public Sub WaitFor(ByVal condition As Func(Of Boolean), ByVal seconds As Integer)
         Dim limit As Date = Now.AddSeconds(seconds)

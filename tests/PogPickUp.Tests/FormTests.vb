@@ -110,6 +110,12 @@ Public Class FormTests
                        Assert.Equal(0, form.txtPickList.SelectionLength)
                        keyDown(Keys.A Or Keys.Control)
                        Assert.Equal(form.txtPickList.Text, form.txtPickList.SelectedText)
+                       ' Ctrl+A as the runtime delivers it also reaches the text box's own handling.
+                       form.txtPickList.Select(0, 0)
+                       form.txtPickList.Focus()
+                       GiveInputFocus(form)
+                       SendKeys.SendWait("^a")
+                       Assert.Equal(form.txtPickList.Text, form.txtPickList.SelectedText)
 
                        form.txtPickList.Select(0, 0)
                        form.cmdCopy.PerformClick()
