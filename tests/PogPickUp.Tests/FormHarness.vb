@@ -48,7 +48,7 @@ Friend Module FormHarness
     End Function
 
     ' SendKeys sends to the window that holds X's input focus, and with no window manager under
-    ' Xvfb nothing gives it to the form.
+    ' Xvfb nothing gives it to the form. 2 is RevertToParent, and a time of zero is CurrentTime.
     Private Declare Function XOpenDisplay Lib "libX11.so.6" (ByVal name As IntPtr) As IntPtr
     Private Declare Function XSetInputFocus Lib "libX11.so.6" (ByVal display As IntPtr, ByVal window As IntPtr, ByVal revertTo As Integer, ByVal time As IntPtr) As Integer
     Private Declare Function XCloseDisplay Lib "libX11.so.6" (ByVal display As IntPtr) As Integer
